@@ -84,12 +84,12 @@ Friend Class AddressRecord
    ''' </summary>
    Private Sub ParseCombinedZip(ByRef inZip As String, ByRef outZip5 As String, ByRef outZip4 As String, ByVal returnZip4 As Boolean)
       Dim tempZip As String
-      If ServiceUtilities.IsValidZip9(inZip) Then
+      If ServiceUtilities.IsValidZipDash4Format(inZip) Then
          tempZip = ServiceUtilities.LeftOf(inZip, "-")
          outZip5 = tempZip
          outZip4 = inZip.Substring(6, 4)
-      ElseIf ServiceUtilities.IsValidZip9NODASH(inZip) Then
-         tempZip = ServiceUtilities.LeftOf(inZip, "-")
+      ElseIf ServiceUtilities.IsValid9ZipFormat(inZip) Then
+         tempZip = inZip.Substring(0, 5)
          outZip5 = tempZip
          outZip4 = inZip.Substring(5, 4)
       Else
@@ -102,7 +102,7 @@ Friend Class AddressRecord
                outZip5 = inZip.Trim()
             End If
          Else
-            If ServiceUtilities.IsValidZip4(inZip) Then
+            If ServiceUtilities.IsValidZip4Format(inZip) Then
                outZip4 = ServiceUtilities.RightOf(inZip, "-")
             Else
                outZip4 = inZip.Trim()

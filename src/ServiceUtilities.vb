@@ -57,6 +57,24 @@ Friend Module ServiceUtilities
         Next
         Return ReturnVal
     End Function
+    ''' <summary>
+    ''' Gives the text before the first Delimiter, or the whole text when there is none, e.g.
+    ''' "77058-1234" gives "77058" and "77058" gives "77058".
+    ''' </summary>
+    Friend Function LeftOf(ByVal StringVal As String, ByVal Delimiter As String) As String
+        Dim Position As Integer = StringVal.IndexOf(Delimiter, StringComparison.Ordinal)
+        If Position < 0 Then Return StringVal
+        Return StringVal.Substring(0, Position)
+    End Function
+    ''' <summary>
+    ''' Gives the text after the first Delimiter, or the whole text when there is none, e.g.
+    ''' "77058-1234" gives "1234" and "1234" gives "1234".
+    ''' </summary>
+    Friend Function RightOf(ByVal StringVal As String, ByVal Delimiter As String) As String
+        Dim Position As Integer = StringVal.IndexOf(Delimiter, StringComparison.Ordinal)
+        If Position < 0 Then Return StringVal
+        Return StringVal.Substring(Position + Delimiter.Length)
+    End Function
 
 #Region "Regular Expressions"
 
@@ -119,9 +137,15 @@ Friend Module ServiceUtilities
     ''' <summary>
     ''' Sends a GET to the URL held in RequestBody. Any failure sets IsError, a fixed message and an
     ''' empty document, and the exception detail is dropped. Failures include a bad URL, a network
-    ''' error, an HTTP error status (GetResponse throws) and a body that is not XML.
+    ''' error, an HTTP error status (GetResponse throws) and a body that is not XML. Proxy settings
+    ''' that fail ValidateProxy are an error with its message, and nothing is sent.
     ''' </summary>
     Friend Sub FetchUspsResponse(ByVal trans As TransactionContext)
+        Dim ProxyMessage As String = ""
+        If Not trans.IsError AndAlso Not Proxy.ValidateProxy(ProxyMessage) Then
+            trans.IsError = True
+            trans.TransactionErrorMessage = ProxyMessage
+        End If
         If Not trans.IsError Then
             Try
                 Dim HTTPReq As WebRequest = System.Net.WebRequest.Create(trans.RequestBody.ToString)
