@@ -20,8 +20,7 @@ Public Class CarrierPickupApi
     ''' </summary>
     Private Class Pickup
         Public Details As List(Of XElement)
-        Public DayOfWeek As String
-        Public PickupDate As String
+        Public Day As Date
         Public Cancelled As Boolean
     End Class
 
@@ -68,13 +67,13 @@ Public Class CarrierPickupApi
                 Return ErrorReply(8, "CONFIRMATION NUMBER " & Confirmation & " WAS NOT FOUND")
             End If
             If Api = "CarrierPickupInquiry" Then
-                Return Reply(Api, Stored.Details, <ConfirmationNumber><%= Confirmation %></ConfirmationNumber>, <DayOfWeek><%= Stored.DayOfWeek %></DayOfWeek>, <Date><%= Stored.PickupDate %></Date>)
+                Return Reply(Api, Stored.Details, <ConfirmationNumber><%= Confirmation %></ConfirmationNumber>, PickupDay(Stored.Day))
             End If
             If Stored.Cancelled Then Return ErrorReply(9, "PICKUP " & Confirmation & " HAS BEEN CANCELLED")
 
             If Api = "CarrierPickupChange" Then
                 Stored.Details = PickupDetails(Request)
-                Return Reply(Api, Stored.Details, <ConfirmationNumber><%= Confirmation %></ConfirmationNumber>, <DayOfWeek><%= Stored.DayOfWeek %></DayOfWeek>, <Date><%= Stored.PickupDate %></Date>, <Status>Pickup changed</Status>)
+                Return Reply(Api, Stored.Details, <ConfirmationNumber><%= Confirmation %></ConfirmationNumber>, PickupDay(Stored.Day), <Status>Pickup changed</Status>)
             End If
             Stored.Cancelled = True
             Dim Address As List(Of XElement) = Stored.Details.FindAll(Function(Element) AddressElementNames.Contains(Element.Name.LocalName))
@@ -83,20 +82,18 @@ Public Class CarrierPickupApi
     End Function
 
     Private Function Availability(ByVal Request As XElement) As XElement
-        Dim Day As Date = NextPickupDay()
-        Return Reply("CarrierPickupAvailability", Elements(Request, AddressElementNames), <DayOfWeek><%= Day.DayOfWeek.ToString() %></DayOfWeek>, <Date><%= FormatDate(Day) %></Date>, <CarrierRoute><%= CarrierRoute(Text(Request, "Address2")) %></CarrierRoute>)
+        Return Reply("CarrierPickupAvailability", Elements(Request, AddressElementNames), PickupDay(NextPickupDay()), <CarrierRoute><%= CarrierRoute(Text(Request, "Address2")) %></CarrierRoute>)
     End Function
 
     ''' <summary>
     ''' Stores the pickup under the next confirmation number: WTC123456789 for the first one.
     ''' </summary>
     Private Function Schedule(ByVal Request As XElement) As XElement
-        Dim Day As Date = NextPickupDay()
-        Dim NewPickup As New Pickup With {.Details = PickupDetails(Request), .DayOfWeek = Day.DayOfWeek.ToString(), .PickupDate = FormatDate(Day)}
+        Dim NewPickup As New Pickup With {.Details = PickupDetails(Request), .Day = NextPickupDay()}
         Dim Confirmation As String = "WTC" & m_NextConfirmation.ToString("000000000", CultureInfo.InvariantCulture)
         m_NextConfirmation += 1
         m_Pickups.Add(Confirmation, NewPickup)
-        Return Reply("CarrierPickupSchedule", NewPickup.Details, <ConfirmationNumber><%= Confirmation %></ConfirmationNumber>, <DayOfWeek><%= NewPickup.DayOfWeek %></DayOfWeek>, <Date><%= NewPickup.PickupDate %></Date>, <CarrierRoute><%= CarrierRoute(Text(Request, "Address2")) %></CarrierRoute>)
+        Return Reply("CarrierPickupSchedule", NewPickup.Details, <ConfirmationNumber><%= Confirmation %></ConfirmationNumber>, PickupDay(NewPickup.Day), <CarrierRoute><%= CarrierRoute(Text(Request, "Address2")) %></CarrierRoute>)
     End Function
 #End Region
 
@@ -110,8 +107,11 @@ Public Class CarrierPickupApi
         Return Day
     End Function
 
-    Private Shared Function FormatDate(ByVal Day As Date) As String
-        Return Day.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
+    ''' <summary>
+    ''' The DayOfWeek and Date (MM/dd/yyyy) elements of a pickup day.
+    ''' </summary>
+    Private Shared Function PickupDay(ByVal Day As Date) As XElement()
+        Return {<DayOfWeek><%= Day.DayOfWeek.ToString() %></DayOfWeek>, <Date><%= Day.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) %></Date>}
     End Function
 
     ''' <summary>
@@ -160,7 +160,7 @@ Public Class CarrierPickupApi
         Return Result
     End Function
 
-    Private Shared Function Reply(ByVal Api As String, ByVal Details As List(Of XElement), ByVal ParamArray Extra As XElement()) As XElement
+    Private Shared Function Reply(ByVal Api As String, ByVal Details As List(Of XElement), ByVal ParamArray Extra As Object()) As XElement
         Return New XElement(Api & "Response", Details, Extra)
     End Function
 
