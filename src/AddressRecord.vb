@@ -57,9 +57,9 @@ Friend Class AddressRecord
 
    Friend Function IsEmpty() As Boolean
       If _address = "" AndAlso _addressApartment = "" AndAlso _addressCity = "" AndAlso _addressState = "" AndAlso _firmName = "" AndAlso _addressZip = "" AndAlso Me.Zip4 = "" AndAlso _urbanization = "" Then
-         Return False
+         Return True
       End If
-      Return True
+      Return False
    End Function
 
    ''' <summary>

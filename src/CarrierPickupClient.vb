@@ -532,7 +532,7 @@ Friend Class CarrierPickupClient
             ao_CarrierPickupAvailabilityRecord.BaseAddressRecord.Normalize()
             ' A record whose base address is empty is rejected; the other fields of the record
             ' do not affect the result.
-            lb_Result = Not (ao_CarrierPickupAvailabilityRecord.BaseAddressRecord.IsEmpty)
+            lb_Result = ao_CarrierPickupAvailabilityRecord.BaseAddressRecord.IsEmpty
         End If
 
         Return lb_Result
@@ -548,7 +548,7 @@ Friend Class CarrierPickupClient
         Else
             ' Corrects case issues with all string fields in ao_CarrierPickupRecord
             ao_CarrierPickupScheduleRecord.Normalize()
-            lb_Result = Not (ao_CarrierPickupScheduleRecord.BaseAddressRecord.IsEmpty)
+            lb_Result = ao_CarrierPickupScheduleRecord.BaseAddressRecord.IsEmpty
         End If
 
         Return lb_Result
@@ -564,7 +564,7 @@ Friend Class CarrierPickupClient
         Else
             ' Corrects case issues with all string fields in ao_CarrierPickupRecord
             ao_CarrierPickupCancelRecord.Normalize()
-            lb_Result = Not (ao_CarrierPickupCancelRecord.BaseAddressRecord.IsEmpty)
+            lb_Result = ao_CarrierPickupCancelRecord.BaseAddressRecord.IsEmpty
         End If
 
         Return lb_Result
@@ -584,7 +584,7 @@ Friend Class CarrierPickupClient
             ' That happens after Normalize and before the address check, so it does not affect
             ' whether the record is rejected.
             ServiceUtilities.SanitizeInput(ao_CarrierPickupChangeRecord.ConfirmationNumber)
-            lb_Result = Not (ao_CarrierPickupChangeRecord.BaseAddressRecord.IsEmpty)
+            lb_Result = ao_CarrierPickupChangeRecord.BaseAddressRecord.IsEmpty
         End If
 
         Return lb_Result
@@ -600,7 +600,7 @@ Friend Class CarrierPickupClient
         Else
             ' The inquiry record calls Reset, not Normalize, before the empty-address check.
             ao_CarrierPickupInquiryRecord.Reset()
-            lb_Result = Not (ao_CarrierPickupInquiryRecord.BaseAddressRecord.IsEmpty)
+            lb_Result = ao_CarrierPickupInquiryRecord.BaseAddressRecord.IsEmpty
         End If
 
         Return lb_Result

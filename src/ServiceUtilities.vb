@@ -148,7 +148,8 @@ Friend Module ServiceUtilities
         End If
         If Not trans.IsError Then
             Try
-                Dim HTTPReq As WebRequest = System.Net.WebRequest.Create(trans.RequestBody.ToString)
+                ' A # in the request text is sent as %23, so it does not start a URL fragment.
+                Dim HTTPReq As WebRequest = System.Net.WebRequest.Create(trans.RequestBody.ToString.Replace("#", "%23"))
                 HTTPReq.Timeout = RequestTimeoutMs
                 If Proxy.ProxyEnabled Then 'set proxy stuff if we are enabled
                     Dim mCreds As NetworkCredential
@@ -290,15 +291,16 @@ Friend Module ServiceUtilities
     End Function
 
     ''' <summary>
-    ''' Reverses EscapeXml's five entities. Null gives an empty string.
+    ''' Reverses EscapeXml's five entities, "&amp;amp;" last, so "&amp;amp;lt;" gives "&amp;lt;" back.
+    ''' Null gives an empty string.
     ''' </summary>
     Friend Function UnescapeXml(ByVal StringToCheck As String) As String
         If IsNothing(StringToCheck) Then Return ""
-        StringToCheck = StringToCheck.Replace("&amp;", "&")
         StringToCheck = StringToCheck.Replace("&lt;", "<")
         StringToCheck = StringToCheck.Replace("&gt;", ">")
         StringToCheck = StringToCheck.Replace("&apos;", "'")
         StringToCheck = StringToCheck.Replace("&quot;", """")
+        StringToCheck = StringToCheck.Replace("&amp;", "&")
         Return StringToCheck
     End Function
 

@@ -53,9 +53,9 @@ Public Class PickupJobTests
 
     <Fact>
     Public Sub AvailabilityEchoesAddressWithPickupDay()
-        Dim Response As CarrierPickupAvailabilityResponse = m_Service.CarrierPickupAvailabilityRequest(New CarrierPickupAvailabilityRecord With {.StreetAddress = "1390 Market Street", .City = "Houston", .State = "tx", .Zip5 = "77058"})
+        Dim Response As CarrierPickupAvailabilityResponse = m_Service.CarrierPickupAvailabilityRequest(New CarrierPickupAvailabilityRecord With {.StreetAddress = "1390 Market Street", .SuiteOrApartment = "Apt #4", .City = "Houston", .State = "tx", .Zip5 = "77058"})
         Assert.True(Response.TransactionSuccessful, Response.TransactionErrorMessage)
-        Assert.Equal({"1390 MARKET STREET", "HOUSTON", "TX", "77058"}, {Response.StreetAddress, Response.City, Response.State, Response.Zip5})
+        Assert.Equal({"1390 MARKET STREET", "APT #4", "HOUSTON", "TX", "77058"}, {Response.StreetAddress, Response.SuiteOrApartment, Response.City, Response.State, Response.Zip5})
         Dim PickupDay As Date = Date.ParseExact(Response.PickupDate, "MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
         Assert.True(PickupDay > Date.Today)
         Assert.Equal(PickupDay.DayOfWeek.ToString().ToUpper(), Response.PickupDayOfWeek)
