@@ -7,7 +7,7 @@ Option Strict On
 ''' </summary>
 Friend Class AddressRecord
 
-#Region "task 1 - AddressRecord - fields"
+#Region "Fields"
    Private _address As String = ""
    Private _addressApartment As String = ""
    Private _addressCity As String = ""
@@ -19,7 +19,7 @@ Friend Class AddressRecord
 
 #End Region
 
-#Region "task 2 - AddressRecord - methods"
+#Region "Methods"
 
    ''' <summary>
    ''' Copies field by field. Every field is a string, so the copy shares no mutable state with this

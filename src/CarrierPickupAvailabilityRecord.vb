@@ -6,7 +6,7 @@ Option Strict On
 ''' </summary>
 Public Class CarrierPickupAvailabilityRecord
 
-#Region "task 1 - Carrier Pickup Availability Record - fields"
+#Region "Fields"
 
    ''' <summary>
    ''' This record carries only the pickup address. It has no contact, package or confirmation
@@ -16,7 +16,7 @@ Public Class CarrierPickupAvailabilityRecord
 
 #End Region
 
-#Region "task 2 - Carrier Pickup Availability Record - properties"
+#Region "Properties"
    ''' <summary>
    ''' This property is not part of the public interface of this class.
    ''' </summary>

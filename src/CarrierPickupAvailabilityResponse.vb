@@ -6,7 +6,7 @@ Option Strict On
 ''' </summary>
 Public Class CarrierPickupAvailabilityResponse
 
-#Region "task 1 - Carrier Pickup Availability Response - fields"
+#Region "Fields"
 
    ''' <summary>
    ''' All text fields start as "" and the success flag starts as False. An unfilled response
@@ -29,7 +29,7 @@ Public Class CarrierPickupAvailabilityResponse
 
 #End Region
 
-#Region "task 2 - Carrier Pickup Availability Response - properties"
+#Region "Properties"
 
     ''' <summary>
     ''' Represents the response that the Carrier Pickup Availability Web service sends back.

@@ -6,14 +6,14 @@ Option Strict On
 ''' </summary>
 Public Class CarrierPickupCancelRecord
 
-#Region "task 1 - Carrier Pickup Cancel Record - fields"
+#Region "Fields"
 
    Private _baseAddress As New AddressRecord
    Private _confirmationNumber As String = ""
 
 #End Region
 
-#Region "task 2 - Carrier Pickup Cancel Record - methods"
+#Region "Methods"
 
    ''' <summary>
    ''' The address is copied through its own Duplicate, so later edits to either record's address do
@@ -44,7 +44,7 @@ Public Class CarrierPickupCancelRecord
 
 #End Region
 
-#Region "task 3 - Carrier Pickup Cancel Record - properties"
+#Region "Properties"
    ''' <summary>
    ''' Represents the Pick up Confirmation Number.
    ''' </summary>

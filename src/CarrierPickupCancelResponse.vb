@@ -6,7 +6,7 @@ Option Strict On
 ''' </summary>
 Public Class CarrierPickupCancelResponse
 
-#Region "task 1 - Carrier Pickup Cancel Response - fields"
+#Region "Fields"
 
    ''' <summary>
    ''' Starts as an empty address record, so the address properties below return "" rather than
@@ -30,7 +30,7 @@ Public Class CarrierPickupCancelResponse
 
 #End Region
 
-#Region "task 2 - Carrier Pickup Cancel Response - properties"
+#Region "Properties"
 
    ''' <summary>
    ''' Represents the response that the Cancel Pickup Web service sends back.

@@ -8,7 +8,7 @@ Option Strict On
 ''' </summary>
 Public Class _ScheduleChangeBase
 
-#Region "task 1 - _ScheduleChangeBase - fields"
+#Region "Fields"
 
    Private _primaryAddress As New AddressRecord
    Private _firstName As String = ""
@@ -28,7 +28,7 @@ Public Class _ScheduleChangeBase
 
 #End Region
 
-#Region "task 2- _ScheduleChangeBase - methods"
+#Region "Methods"
 
    ''' <summary>
    ''' Only the address, the names and the special instructions go through SanitizeInput. Phone
@@ -72,7 +72,7 @@ Public Class _ScheduleChangeBase
 
 #End Region
 
-#Region "task 3 - _ScheduleChangeBase - properties"
+#Region "Properties"
 
    Public Overloads Property PackageCountOtherPackages() As Integer
       Get
