@@ -26,16 +26,16 @@ Friend Class AddressRecord
    ''' record.
    ''' </summary>
    Friend Function Duplicate() As AddressRecord
-      Dim xdoc As New AddressRecord()
-      xdoc._address = _address
-      xdoc._addressApartment = _addressApartment
-      xdoc._addressCity = _addressCity
-      xdoc._addressState = _addressState
-      xdoc._addressZip = _addressZip
-      xdoc._addressZip4 = _addressZip4
-      xdoc._firmName = _firmName
-      xdoc._urbanization = _urbanization
-      Return xdoc
+      Dim newAddressRecord As New AddressRecord()
+      newAddressRecord._address = _address
+      newAddressRecord._addressApartment = _addressApartment
+      newAddressRecord._addressCity = _addressCity
+      newAddressRecord._addressState = _addressState
+      newAddressRecord._addressZip = _addressZip
+      newAddressRecord._addressZip4 = _addressZip4
+      newAddressRecord._firmName = _firmName
+      newAddressRecord._urbanization = _urbanization
+      Return newAddressRecord
    End Function
 
    ''' <summary>

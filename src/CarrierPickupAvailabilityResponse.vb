@@ -25,7 +25,7 @@ Public Class CarrierPickupAvailabilityResponse
    ''' <summary>
    ''' Holds the response XML text that ResponseXMLDoc returns.
    ''' </summary>
-   Friend AddressTextHelper As String = ""
+   Friend ResponseXml As String = ""
 
 #End Region
 
@@ -36,7 +36,7 @@ Public Class CarrierPickupAvailabilityResponse
     ''' </summary>
     Public ReadOnly Property ResponseXMLDoc() As String
         Get
-            Return AddressTextHelper
+            Return ResponseXml
         End Get
     End Property
 

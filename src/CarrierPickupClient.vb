@@ -84,7 +84,7 @@ Friend Class CarrierPickupClient
         lo_rsp.RequestXml = lo_Transaction.RequestBody.ToString
         ' The reply XML is stored on both paths, so an error response still carries whatever
         ' XMLResponse held when the call ended.
-        lo_rsp.AddressTextHelper = lo_Transaction.XMLResponse.OuterXml
+        lo_rsp.ResponseXml = lo_Transaction.XMLResponse.OuterXml
         Return lo_rsp
     End Function
 
@@ -222,8 +222,7 @@ Friend Class CarrierPickupClient
         Dim lo_rsp As CarrierPickupInquiryResponse = Nothing
         Dim lo_Transaction As New TransactionContext
 
-        ' Same order as in RequestAvailability; the inquiry record is checked after Reset
-        ' instead of Normalize.
+        ' Same order as in RequestAvailability.
         s_SystemInfo.RevalidateLicense()
 
         'Validate input
@@ -598,8 +597,7 @@ Friend Class CarrierPickupClient
             ao_CarrierPickupInquiryRecord = New CarrierPickupInquiryRecord
             lb_Result = True
         Else
-            ' The inquiry record calls Reset, not Normalize, before the empty-address check.
-            ao_CarrierPickupInquiryRecord.Reset()
+            ao_CarrierPickupInquiryRecord.Normalize()
             lb_Result = ao_CarrierPickupInquiryRecord.BaseAddressRecord.IsEmpty
         End If
 

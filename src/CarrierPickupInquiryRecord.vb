@@ -37,7 +37,7 @@ Public Class CarrierPickupInquiryRecord
     ''' the field ByRef, so m_Confirmation itself is rewritten: "&amp;" becomes a space, and "&lt;"
     ''' and "&gt;" are removed.
     ''' </summary>
-    Friend Sub Reset()
+    Friend Sub Normalize()
         m_Base.Normalize()
         SanitizeInput(m_Confirmation)
     End Sub

@@ -3,9 +3,9 @@
 ''' routines do nothing once IsError is set.
 ''' </summary>
 Friend Class TransactionContext
-    Private m_StringBuilder As Text.StringBuilder
+    Private m_RequestBody As Text.StringBuilder
     Public Sub New()
-        m_StringBuilder = New Text.StringBuilder()
+        m_RequestBody = New Text.StringBuilder()
     End Sub
     Private m_Error As Boolean = False
     Public Property IsError() As Boolean
@@ -22,10 +22,10 @@ Friend Class TransactionContext
     ''' </summary>
     Public Property RequestBody() As Text.StringBuilder
         Get
-            Return m_StringBuilder
+            Return m_RequestBody
         End Get
         Set(ByVal value As Text.StringBuilder)
-            m_StringBuilder = value
+            m_RequestBody = value
         End Set
     End Property
     Private m_ErrorMessage As String = ""

@@ -88,7 +88,7 @@ Public Class USPSCarrierPickupService
   Private Const csSETTINGS_PATH As String = "SOFTWARE\USPSCarrierPickupTool\Settings"
   Private Const csDEFAULT_COMPANY_NAME As String = "Q2FSaVBqWXZiZ2Y2amQ4ZA=="
 
-  Private m_SDK As CarrierPickupClient
+  Private m_Client As CarrierPickupClient
 #End Region
 
 #Region "Constructors"
@@ -100,7 +100,7 @@ Public Class USPSCarrierPickupService
     m_LibVersion = ServiceUtilities.GetAssemblyVersion()
 
     ' One client per service instance; all public request methods go through it.
-    m_SDK = New CarrierPickupClient
+    m_Client = New CarrierPickupClient
   End Sub
 
 #End Region
@@ -172,7 +172,7 @@ Public Class USPSCarrierPickupService
   Public Function CarrierPickupAvailabilityRequest(ByVal AvailabilityRecord As CarrierPickupAvailabilityRecord) As CarrierPickupAvailabilityResponse
     ' The last argument is False for live requests and True in every sample method. This flag is
     ' the only difference between a live call and its sample counterpart.
-    Return m_SDK.RequestAvailability(USPSUserIDLic, AvailabilityRecord, m_LicMgr, False)
+    Return m_Client.RequestAvailability(USPSUserIDLic, AvailabilityRecord, m_LicMgr, False)
   End Function
 #End Region
 
@@ -196,7 +196,7 @@ Public Class USPSCarrierPickupService
       .Zip4 = "1234"
     End With
 
-    Return m_SDK.RequestAvailability(USPSUserIDLic, availabilityRecord, _
+    Return m_Client.RequestAvailability(USPSUserIDLic, availabilityRecord, _
                                      m_LicMgr, True)
   End Function
 #End Region
@@ -216,7 +216,7 @@ Public Class USPSCarrierPickupService
       .Zip5 = "77058"
     End With
 
-    Return m_SDK.RequestAvailability(USPSUserIDLic, availabilityRecord, _
+    Return m_Client.RequestAvailability(USPSUserIDLic, availabilityRecord, _
                                      m_LicMgr, True)
   End Function
 #End Region
@@ -239,7 +239,7 @@ Public Class USPSCarrierPickupService
   ''' <param name="ScheduleRecord"> The CarrierPickupScheduleRecord object containing the data needed to 
   '''   schedule a carrier pickup.</param>
   Public Function CarrierPickupScheduleRequest(ByVal ScheduleRecord As CarrierPickupScheduleRecord) As CarrierPickupScheduleResponse
-    Return m_SDK.RequestSchedule(USPSUserIDLic, ScheduleRecord, m_LicMgr, False)
+    Return m_Client.RequestSchedule(USPSUserIDLic, ScheduleRecord, m_LicMgr, False)
   End Function
 #End Region
 
@@ -277,7 +277,7 @@ Public Class USPSCarrierPickupService
       .SpecialInstructions = "Packages are behind the screen door."
     End With
 
-    Return m_SDK.RequestSchedule(USPSUserIDLic, scheduleRecord, _
+    Return m_Client.RequestSchedule(USPSUserIDLic, scheduleRecord, _
                                  m_LicMgr, True)
   End Function
 
@@ -306,7 +306,7 @@ Public Class USPSCarrierPickupService
       .PackageLocation = PackageLocations.FrontDoor
     End With
 
-    Return m_SDK.RequestSchedule(USPSUserIDLic, scheduleRecord, _
+    Return m_Client.RequestSchedule(USPSUserIDLic, scheduleRecord, _
                                  m_LicMgr, True)
   End Function
 
@@ -327,7 +327,7 @@ Public Class USPSCarrierPickupService
   ''' <param name="CancelRecord"> The CarrierPickupCancel object containing the confirmation number of the record to be 
   '''   cancelled.</param>
   Public Function CarrierPickupCancelRequest(ByVal CancelRecord As CarrierPickupCancelRecord) As CarrierPickupCancelResponse
-    Return m_SDK.RequestCancel(USPSUserIDLic, CancelRecord, m_LicMgr, False)
+    Return m_Client.RequestCancel(USPSUserIDLic, CancelRecord, m_LicMgr, False)
   End Function
 #End Region
 
@@ -353,7 +353,7 @@ Public Class USPSCarrierPickupService
       .ConfirmationNumber = "WTC123456789"
     End With
 
-    Return m_SDK.RequestCancel(USPSUserIDLic, cancelRecord, _
+    Return m_Client.RequestCancel(USPSUserIDLic, cancelRecord, _
                                m_LicMgr, True)
   End Function
 #End Region
@@ -373,7 +373,7 @@ Public Class USPSCarrierPickupService
       .ConfirmationNumber = "WTC123456789"
     End With
 
-    Return m_SDK.RequestCancel(USPSUserIDLic, cancelRecord, _
+    Return m_Client.RequestCancel(USPSUserIDLic, cancelRecord, _
                                m_LicMgr, True)
   End Function
 
@@ -393,7 +393,7 @@ Public Class USPSCarrierPickupService
   ''' <param name="ChangeRecord"> The CarrierPickupChangeRecord object containing the modified data needed to 
   '''   change a carrier pickup.</param>
   Public Function CarrierPickupChangeRequest(ByVal ChangeRecord As CarrierPickupChangeRecord) As CarrierPickupChangeResponse
-    Return m_SDK.RequestChange(USPSUserIDLic, ChangeRecord, m_LicMgr, False)
+    Return m_Client.RequestChange(USPSUserIDLic, ChangeRecord, m_LicMgr, False)
   End Function
 #End Region
 
@@ -429,7 +429,7 @@ Public Class USPSCarrierPickupService
       .ConfirmationNumber = "WTC123456789"
     End With
 
-    Return m_SDK.RequestChange(USPSUserIDLic, changeRecord, _
+    Return m_Client.RequestChange(USPSUserIDLic, changeRecord, _
                                m_LicMgr, True)
   End Function
 #End Region
@@ -456,7 +456,7 @@ Public Class USPSCarrierPickupService
       .ConfirmationNumber = "WTC123456789"
     End With
 
-    Return m_SDK.RequestChange(USPSUserIDLic, changeRecord, _
+    Return m_Client.RequestChange(USPSUserIDLic, changeRecord, _
                                m_LicMgr, True)
   End Function
 #End Region
@@ -475,7 +475,7 @@ Public Class USPSCarrierPickupService
   ''' <param name="InquiryRecord"> The CarrierPickupInquiryRecord object containing the confirmation number 
   '''   of the record to be inquired upon.</param>
   Public Function CarrierPickupInquiryRequest(ByVal InquiryRecord As CarrierPickupInquiryRecord) As CarrierPickupInquiryResponse
-    Return m_SDK.RequestInquiry(USPSUserIDLic, InquiryRecord, m_LicMgr, False)
+    Return m_Client.RequestInquiry(USPSUserIDLic, InquiryRecord, m_LicMgr, False)
   End Function
 #End Region
 
@@ -497,7 +497,7 @@ Public Class USPSCarrierPickupService
       .ConfirmationNumber = "WTC123456789"
     End With
 
-    Return m_SDK.RequestInquiry(USPSUserIDLic, inquiryRecord, _
+    Return m_Client.RequestInquiry(USPSUserIDLic, inquiryRecord, _
                                 m_LicMgr, True)
   End Function
 #End Region
@@ -516,7 +516,7 @@ Public Class USPSCarrierPickupService
       .ConfirmationNumber = "WTC123456789"
     End With
 
-    Return m_SDK.RequestInquiry(USPSUserIDLic, inquiryRecord, m_LicMgr, True)
+    Return m_Client.RequestInquiry(USPSUserIDLic, inquiryRecord, m_LicMgr, True)
   End Function
 #End Region
 
