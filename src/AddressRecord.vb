@@ -83,21 +83,17 @@ Friend Class AddressRecord
    ''' the dash at index 5. Without a dash, Zip4 is read from index 5.
    ''' </summary>
    Private Sub ParseCombinedZip(ByRef inZip As String, ByRef outZip5 As String, ByRef outZip4 As String, ByVal returnZip4 As Boolean)
-      Dim tempZip As String
       If ServiceUtilities.IsValidZipDash4Format(inZip) Then
-         tempZip = ServiceUtilities.LeftOf(inZip, "-")
-         outZip5 = tempZip
+         outZip5 = ServiceUtilities.LeftOf(inZip, "-")
          outZip4 = inZip.Substring(6, 4)
       ElseIf ServiceUtilities.IsValid9ZipFormat(inZip) Then
-         tempZip = inZip.Substring(0, 5)
-         outZip5 = tempZip
+         outZip5 = inZip.Substring(0, 5)
          outZip4 = inZip.Substring(5, 4)
       Else
          ' Input that fails validation is still stored. It is only trimmed, not upper-cased.
          If returnZip4 = False Then
             If ServiceUtilities.IsValidZip5(inZip) Then
-               tempZip = ServiceUtilities.LeftOf(inZip, "-")
-               outZip5 = tempZip
+               outZip5 = ServiceUtilities.LeftOf(inZip, "-")
             Else
                outZip5 = inZip.Trim()
             End If

@@ -21,7 +21,6 @@ Friend Module ServiceUtilities
     Private Const EMAIL_ADDRESS_REGULAR_EXPRESSION As String = "[A-Z0-9._%-]+@[A-Z0-9._%-]+\.[A-Z]{2,4}"
     Private Const PHONE_NUMBER_REGULAR_EXPRESSION As String = "^(\d{10})(?x)$"
 #End Region
-    Private PhoneNumberRegEx As Regex
     ''' <param name="SearchStartDate">MMyyyy</param>
     Friend Function FormatMonthYear(ByVal SearchStartDate As Date) As String
         ' Formats as month then year, e.g. a date in March gives "03" followed by the four-digit
@@ -84,8 +83,7 @@ Friend Module ServiceUtilities
     Friend Function IsValidPhoneFormat(ByVal PhoneNumber As String) As Boolean
         ' Exactly ten digits and nothing else, so punctuated numbers must go through ExtractDigits
         ' first. A null argument makes Regex throw.
-        PhoneNumberRegEx = New Regex(PHONE_NUMBER_REGULAR_EXPRESSION)
-        Return PhoneNumberRegEx.IsMatch(PhoneNumber)
+        Return Regex.IsMatch(PhoneNumber, PHONE_NUMBER_REGULAR_EXPRESSION)
     End Function
     Friend Function GetEmailAddress(ByVal EmailAddress As String) As String
         Return Regex.Match(EmailAddress, EMAIL_ADDRESS_REGULAR_EXPRESSION, RegexOptions.IgnoreCase).ToString()
@@ -287,7 +285,7 @@ Friend Module ServiceUtilities
     End Sub
 
     Friend Function GetAssemblyVersion() As String
-        Return CStr(FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).ProductMajorPart) & "." & CStr(FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).ProductMinorPart)
+        Return FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).ProductMajorPart & "." & FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).ProductMinorPart
     End Function
 
     ''' <summary>

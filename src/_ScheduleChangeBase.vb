@@ -190,13 +190,12 @@ Public Class _ScheduleChangeBase
    Private Function CleanPhone(ByVal phone As String, Optional ByVal AddParentheses As Boolean = True) As String
       Dim validChars As String = ""
       Dim y As Integer
-      Dim returnValue As String = ""
 
-      If IsNothing(phone) Then Return returnValue
+      If IsNothing(phone) Then Return ""
 
       For y = 0 To phone.Length - 1
          ' Char.IsDigit accepts any Unicode decimal digit, not only 0 to 9.
-         If Char.IsDigit(phone.Chars(y)) Then validChars += CStr(phone.Chars(y))
+         If Char.IsDigit(phone.Chars(y)) Then validChars += phone.Chars(y)
       Next
 
       If AddParentheses Then
